@@ -67,7 +67,7 @@ Module Module2
                 ' ************************************************************************
                 '  Wait for acquisition complete
                 ' ************************************************************************
-                myScope.Status.set_Register(AgL453xStatusRegisterEnum.AgL453xStatusRegisterConditionRegister, AgL453xStatusSubRegisterEnum.AgL453xStatusSubRegisterStatus, 512)      'bit 9
+                myScope.Status.set_Register(AgL453xStatusRegisterEnum.AgL453xStatusRegisterEnableRegister, AgL453xStatusSubRegisterEnum.AgL453xStatusSubRegisterStatus, 512)      'bit 9
                 Dim delay As Integer
                 Do
                     ' This spins with no pause or timeout until the serial-poll byte reaches 128

@@ -166,7 +166,7 @@ Namespace Agilent.AgL453x.Interop
     End Enum
 
     Public Enum AgL453xStatusRegisterEnum
-        AgL453xStatusRegisterConditionRegister
+        AgL453xStatusRegisterEnableRegister
     End Enum
 
     Public Enum AgL453xStatusSubRegisterEnum
