@@ -68,12 +68,10 @@ Module Module2
                 '  Wait for acquisition complete
                 ' ************************************************************************
                 myScope.Status.set_Register(AgL453xStatusRegisterEnum.AgL453xStatusRegisterEnableRegister, AgL453xStatusSubRegisterEnum.AgL453xStatusSubRegisterStatus, 512)      'bit 9
-                Dim delay As Integer
                 Do
                     ' This spins with no pause or timeout until the serial-poll byte reaches 128
                     ' or more, meaning its top bit (value 128) is set.
-                    delay = myScope.Status.SerialPoll
-                Loop Until delay >= 128
+                Loop Until myScope.Status.SerialPoll >= 128
             End If
 
             ' ************************************************************************
