@@ -11,9 +11,9 @@ Namespace Agilent.AgL453x.Interop
         Public ReadOnly Channel As New AgL453xChannel
         Public ReadOnly Acquisition As New AgL453xAcquisition
         Public ReadOnly Status As New AgL453xStatus
-        Public ReadOnly Measurement As New AgL453xMeasurement With {.D = Me}
-        Public ReadOnly WaveformMeasurement As New AgL453xWaveformMeasurement With {.MeasurementList = New AgL453xMeasurementList With {.D = Me}}
-        Public ReadOnly Property Utility As Ivi.Driver.Interop.IIviDriverUtility = New AgL453xUtility With {.D = Me} Implements Ivi.Driver.Interop.IIviDriver.Utility
+        Public ReadOnly Measurement As New AgL453xMeasurement With {.Driver = Me}
+        Public ReadOnly WaveformMeasurement As New AgL453xWaveformMeasurement With {.MeasurementList = New AgL453xMeasurementList With {.Driver = Me}}
+        Public ReadOnly Property Utility As Ivi.Driver.Interop.IIviDriverUtility = New AgL453xUtility With {.Driver = Me} Implements Ivi.Driver.Interop.IIviDriver.Utility
         Public Initialized As Boolean
 
         Public Sub Initialize(ResourceName As String, IdQuery As Boolean, Reset As Boolean, OptionString As String)
@@ -77,21 +77,21 @@ Namespace Agilent.AgL453x.Interop
     End Class
 
     Public Class AgL453xMeasurement
-        Friend D As AgL453x
+        Friend Driver As AgL453x
         Friend ReadOnly Samples As New Dictionary(Of Integer, Double())
 
         ' Acquires one record on each configured channel: a 1 kHz sine from t = 0, each period sampled alike.
         Public Sub Initiate()
-            Dim rate = D.Acquisition.Rate
-            For Each c In D.Channel.Ranges
-                Samples(c.Key) = Enumerable.Range(0, D.Acquisition.Size).Select(Function(k) c.Value / 4 * Math.Sin(2 * Math.PI * (k * 1000.0 Mod rate) / rate)).ToArray()
+            Dim rate = Driver.Acquisition.Rate
+            For Each c In Driver.Channel.Ranges
+                Samples(c.Key) = Enumerable.Range(0, Driver.Acquisition.Size).Select(Function(k) c.Value / 4 * Math.Sin(2 * Math.PI * (k * 1000.0 Mod rate) / rate)).ToArray()
             Next
-            D.Status.Condition = D.Status.Condition Or 512
+            Driver.Status.Condition = Driver.Status.Condition Or 512
         End Sub
 
         Public Sub Abort()
             Samples.Clear()
-            D.Status.Condition = D.Status.Condition And Not 512
+            Driver.Status.Condition = Driver.Status.Condition And Not 512
         End Sub
     End Class
 
@@ -105,7 +105,7 @@ Namespace Agilent.AgL453x.Interop
     End Class
 
     Public Class AgL453xMeasurementList
-        Friend D As AgL453x
+        Friend Driver As AgL453x
         ReadOnly Installed As New List(Of (Name As String, Type As AgL453xMeasurementListInstallVoltMeasurementEnum, Channel As Integer))
 
         Public Sub DeleteAll()
@@ -121,10 +121,10 @@ Namespace Agilent.AgL453x.Interop
         End Function
 
         Function Measure(m As (Name As String, Type As AgL453xMeasurementListInstallVoltMeasurementEnum, Channel As Integer)) As AgL453xVerboseResults
-            Dim start = D.WaveformMeasurement.Start, rate = D.Acquisition.Rate
-            Dim s = If(D.Measurement.Samples.GetValueOrDefault(m.Channel), {}).Skip(start).Take(D.WaveformMeasurement.Count).ToArray()
+            Dim start = Driver.WaveformMeasurement.Start, rate = Driver.Acquisition.Rate
+            Dim s = If(Driver.Measurement.Samples.GetValueOrDefault(m.Channel), {}).Skip(start).Take(Driver.WaveformMeasurement.Count).ToArray()
             If s.Length = 0 Then
-                D.Status.Errors.Enqueue((-1, "No samples in the window for measurement " & m.Name))
+                Driver.Status.Errors.Enqueue((-1, "No samples in the window for measurement " & m.Name))
                 Return New AgL453xVerboseResults With {.Rcode = -1}
             End If
             Dim hi = Array.IndexOf(s, s.Max()), lo = Array.IndexOf(s, s.Min())
@@ -143,10 +143,10 @@ Namespace Agilent.AgL453x.Interop
 
     Public Class AgL453xUtility
         Implements Ivi.Driver.Interop.IIviDriverUtility
-        Friend D As AgL453x
+        Friend Driver As AgL453x
 
         Public Sub ErrorQuery(ByRef ErrorCode As Integer, ByRef ErrorMessage As String) Implements Ivi.Driver.Interop.IIviDriverUtility.ErrorQuery
-            Dim e = If(D.Status.Errors.Count > 0, D.Status.Errors.Dequeue(), (0, "No error"))
+            Dim e = If(Driver.Status.Errors.Count > 0, Driver.Status.Errors.Dequeue(), (0, "No error"))
             ErrorCode = e.Item1 : ErrorMessage = e.Item2
         End Sub
     End Class
